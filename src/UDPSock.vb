@@ -13,7 +13,7 @@ Friend Class UDPSock
     Public Sub New(Optional ByVal Listen As Boolean = False, Optional ByVal ListenPort As Integer = 0)
         PData = New PerIOData
         PData.Sock = New System.Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.IP)
-        PData.Sock.SetSocketOption(Net.Sockets.SocketOptionLevel.Udp, Net.Sockets.SocketOptionName.NoChecksum, 1)
+        If OperatingSystem.IsWindows() Then PData.Sock.SetSocketOption(Net.Sockets.SocketOptionLevel.Udp, Net.Sockets.SocketOptionName.NoChecksum, 1)
 
         If Listen Then
             EP = New System.Net.IPEndPoint(System.Net.IPAddress.Any, ListenPort)
