@@ -165,7 +165,7 @@ Public Class clsUDPSMS
     End Function
 
     Private Function _PollEventDB() As Boolean
-        Dim strMsg As String = "POLLEMAIL"
+        Dim strMsg As String = "POLLEVENT"
 
         ''Wait for a maximum of 2 seconds for any reply and timeout if none received
         iAck = 8 ''4 loops per second @ 4 loops = 1 sec
@@ -193,7 +193,7 @@ Public Class clsUDPSMS
     End Function
 
     Private Function _InitEventDB() As Boolean
-        Dim strMsg As String = "INITEMAIL"
+        Dim strMsg As String = "INITEVENT"
 
         ''Wait for a maximum of 2 seconds for any reply and timeout if none received
         iAck = 8 ''4 loops per second @ 4 loops = 1 sec
