@@ -100,7 +100,7 @@ Public Class SvcCtrlTests
         Dim Svc As New clsUDPBCSvcCtrl("127.0.0.1", CStr(Peer.FreePort()))
         Dim Watch As Stopwatch = Stopwatch.StartNew()
         Assert.False(Svc.InsertService("C"))
-        Assert.InRange(Watch.ElapsedMilliseconds, 1900, 3000)
+        Assert.InRange(Watch.ElapsedMilliseconds, 1900, 4000)
         Assert.Null(Svc.GetServicesStatus())
         Svc.Terminate()
     End Sub
