@@ -57,7 +57,7 @@ Friend Class UDPSock
         End Try
 
 
-        the_data.Buffer = New Byte(1023) {}
+        the_data.Buffer = New Byte(PerIOData.BufferSize - 1) {}
 
         Try
 

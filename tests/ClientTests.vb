@@ -73,6 +73,8 @@ Public Class SvcCtrlTests
             Assert.Equal("GETSVCST", P.LastCommand)
             Assert.Equal({"Name", "Status"}, Table.Columns.Cast(Of DataColumn).Select(Function(C) C.ColumnName))
             Assert.Equal({"A=Running", "B=Stopped"}, Table.Rows.Cast(Of DataRow).Select(Function(R) R("Name") & "=" & R("Status")))
+            P.Reply = "R|" & String.Join("|", Enumerable.Range(1, 40).Select(Function(I) "Service" & I & "=Running"))
+            Assert.Equal(40, Svc.GetServicesStatus().Rows.Count)
             Svc.Terminate()
         End Using
     End Sub
