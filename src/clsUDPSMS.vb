@@ -242,9 +242,7 @@ Public Class clsUDPSMS
     End Function
 
     Private Sub UDP_DataArrival(ByVal Data As String, ByVal FromIPAddr As String, ByVal FromPort As Integer) Handles UDP.DataArrival
-        Dim CMP As String = Left(Data, 1)
-
-        Select Case CMP
+        Select Case Left(Data, 1)
             Case "P" '' Fine, successful
                 bAck = True
         End Select
