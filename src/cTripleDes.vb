@@ -99,7 +99,7 @@ Class cTripleDES
                 Result(i) = data(i)
             Else
                 ''Then XOR for the rest
-                Result(i Mod Len) = CByte(Result(i Mod Len) Xor data(i))
+                Result(i Mod Len) = Result(i Mod Len) Xor data(i)
             End If
         Next
         Return Result
@@ -109,7 +109,7 @@ Class cTripleDES
         Dim Result As String
 
         For i As Integer = LBound(Data) To UBound(Data)
-            Dim strTmp As String = ConvLongToB62(CInt(Data(i)))
+            Dim strTmp As String = ConvLongToB62(Data(i))
             Result = Result & IIf(Len(strTmp) Mod 2 > 0, "0", "") & strTmp
         Next
         Return Result
