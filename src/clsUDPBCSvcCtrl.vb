@@ -76,18 +76,18 @@ Public Class clsUDPBCSvcCtrl
             ''Process strReplies and load data into temporary table
             ''Data Format [MEMBER]=[STATUS]|[MEMBER]=[STATUS]| ...
 
-            Dim str2 As String
-            Dim DarR As DataRow
-            For Each str2 In Split(strReplies, "|")
-                Dim Ar() As String = Split(str2, "=")
+            Dim strPair As String
+            Dim DRReply As DataRow
+            For Each strPair In Split(strReplies, "|")
+                Dim Ar() As String = Split(strPair, "=")
 
                 If Ar.Length = 2 Then ''Only reads in 2 valid data
-                    DarR = DTReplies.NewRow()
-                    DarR("Name") = Ar(0)
-                    DarR("Status") = Ar(1)
-                    DTReplies.Rows.Add(DarR)
+                    DRReply = DTReplies.NewRow()
+                    DRReply("Name") = Ar(0)
+                    DRReply("Status") = Ar(1)
+                    DTReplies.Rows.Add(DRReply)
 
-                    DarR = Nothing
+                    DRReply = Nothing
                     Ar = Nothing
                 End If
 
